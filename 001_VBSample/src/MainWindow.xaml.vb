@@ -315,6 +315,18 @@ Partial Public Class MainWindow
             End If
         End If
     End Sub
+    Private Sub BtnRecog_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        SetMessage("")
+        If (Not m_App Is Nothing) And (Not cbLang.SelectedItem Is Nothing) Then
+            ' The list holds charset names, or digits for a code the enum lacks; Parse takes both.
+            Dim lang As RecogCharset = [Enum].Parse(GetType(RecogCharset), cbLang.SelectedItem)
+            Dim strResult As String = ""
+            ' Recognises the card the last scan left in the SDK's memory.
+            Dim iRes As Integer = m_App.RecogCardInMemory(lang, strResult)
+            tbResult.Text = strResult
+            SetErrorMsg(iRes)
+        End If
+    End Sub
     Private Sub serailBox_PreviewGotKeyboardFocus(sender As Object, e As System.Windows.Input.KeyboardFocusChangedEventArgs)
         ' This runs on every keyboard focus, so the box is emptied each time it regains focus, not
         ' only the first time.

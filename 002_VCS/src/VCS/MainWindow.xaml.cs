@@ -201,6 +201,21 @@ namespace VCS
                     cbLang.SelectedIndex = 0;
             }
         }
+
+        private void BtnRecog_Click(object sender, RoutedEventArgs e)
+        {
+            SetMessage("");
+            if (m_App != null && cbLang.SelectedItem != null)
+            {
+                // The list holds charset names, or digits for a code the enum lacks; Parse takes both.
+                WCSDKDefine.RecogCharset charset = (WCSDKDefine.RecogCharset)Enum.Parse(typeof(WCSDKDefine.RecogCharset), (String)cbLang.SelectedItem);
+                String strResult = "";
+                // Recognises the card the last scan left in the SDK's memory.
+                int rtn = m_App.RecogCardInMemory((UInt16)charset, ref strResult);
+                tbResult.Text = strResult;
+                SetErrorMsg((WCSDKDefine.WCS_RTN)rtn);
+            }
+        }
         
         private void Window_Unloaded(object sender, RoutedEventArgs e)
         {
