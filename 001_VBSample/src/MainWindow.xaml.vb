@@ -280,8 +280,10 @@ Partial Public Class MainWindow
         If (Not m_App Is Nothing) Then
             Try
                 m_App.UnInitSDK()
-                ' This drops the reference without releasing the COM object. The next Init click
-                ' then builds a new instance, and Window_Closed skips cleanup for this one.
+                ' Releases the COM object as Window_Closed does, so the scanner is not held.
+                While (System.Runtime.InteropServices.Marshal.ReleaseComObject(m_App) > 0)
+
+                End While
                 m_App = Nothing
                 SetMessage("Success End")
             Catch eE As Exception

@@ -168,9 +168,10 @@ namespace VCS
             {
                 try
                 {
-                    // The reference is cleared only if uninitialising does not throw, so a failed
-                    // End leaves the object in place for the close handler.
+                    // The object is released and cleared only if uninitialising does not throw, so
+                    // a failed End leaves it in place for the close handler.
                     m_App.UnInitSDK();
+                    while (Marshal.ReleaseComObject(m_App) > 0) ;
                     m_App = null;
                     SetMessage("Success End");
                 }
