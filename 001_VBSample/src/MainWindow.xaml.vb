@@ -156,16 +156,15 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub SetScanFileName()
         Dim strDesktop = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
-        Dim iRes As Integer = 1
-        While (Not iRes = 0)
-            Dim strFileName As String
-            strFileName = strDesktop + "\" + (iRes.ToString() + ".jpg")
+        Dim iFileNum As Integer = 1
+        While (Not iFileNum = 0)
+            Dim strFileName As String = strDesktop + "\" + iFileNum.ToString() + ".jpg"
 
             If File.Exists(strFileName) Then
-                iRes = iRes + 1
+                iFileNum = iFileNum + 1
             Else
                 Me.tbFile.Text = strFileName
-                iRes = 0
+                iFileNum = 0
             End If
         End While
     End Sub
@@ -301,13 +300,13 @@ Partial Public Class MainWindow
                 ' CharSetInSeq returns UShort, and codes above 32767 such as 40969 need this
                 ' unsigned type.
                 Dim lang As UShort = m_App.CharSetInSeq(iSeq)
-                Dim kv As RecogCharset = lang
+                Dim charset As RecogCharset = lang
                 ' Only a code of 0 takes this branch. ToString on any other unlisted code already
                 ' gives its digits.
-                If (kv = 0) Then
+                If (charset = 0) Then
                     cbLang.Items.Add(lang.ToString())
                 Else
-                    cbLang.Items.Add(kv.ToString())
+                    cbLang.Items.Add(charset.ToString())
                 End If
 
                 iSeq = iSeq + 1
