@@ -172,8 +172,7 @@ Partial Public Class MainWindow
     Private Sub SetHWND()
         ' The handle exists only once the window has a source, which is why this runs from
         ' Window_Loaded. Before that m_hWnd stays IntPtr.Zero.
-        Dim wihlp As Interop.WindowInteropHelper = New WindowInteropHelper(Me.MainDlg)
-        m_hWnd = wihlp.Handle
+        m_hWnd = New WindowInteropHelper(Me.MainDlg).Handle
     End Sub
     Private Sub SetErrorMsg(ByVal rtn As WCS_RTN)
         SetMessage(rtn.ToString)

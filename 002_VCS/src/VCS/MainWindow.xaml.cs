@@ -48,7 +48,7 @@ namespace VCS
         /// Stays zero until OnSourceInitialized runs, because a WPF window has no Win32 handle
         /// before its source exists; the SDK calls receive this handle as an int.
         /// </summary>
-        IntPtr m_hWnd = (IntPtr)0;
+        IntPtr m_hWnd = IntPtr.Zero;
         protected override void OnSourceInitialized(EventArgs e)
         {
             base.OnSourceInitialized(e);
@@ -194,9 +194,8 @@ namespace VCS
                     UInt16 cs = m_App.get_CharSetInSeq(i);
                     // Codes the SDK returns that are missing from RecogCharset show as their
                     // number, because enum ToString falls back to the numeric value.
-                    WCSDKDefine.RecogCharset charset = (WCSDKDefine.RecogCharset)(cs);
-                    String strCharset = charset.ToString();
-                    cbLang.Items.Add(strCharset);
+                    WCSDKDefine.RecogCharset charset = (WCSDKDefine.RecogCharset)cs;
+                    cbLang.Items.Add(charset.ToString());
                 }
                 if (cbLang.Items.Count > 0)
                     cbLang.SelectedIndex = 0;
